@@ -59,9 +59,8 @@ Public Class FicheroPromociones
     End Property
 
     ''' <summary>
-    ''' FicheroPromocionesLineas is not one of the types DynamicContractResolver filters. Every
-    ''' property of each line is therefore written, whatever fields were chosen, and null values are
-    ''' written as JSON null.
+    ''' DynamicContractResolver writes only the chosen properties of each line, and null values
+    ''' as JSON null.
     ''' </summary>
     Private _Items As List(Of FicheroPromocionesLineas)
     Public Property Items As List(Of FicheroPromocionesLineas)
@@ -200,4 +199,8 @@ Public Class FicheroPromocionesLineas
         End Set
     End Property
 
+End Class
+
+Public Class FicheroPromocionesCabecera
+    Inherits FicheroCabecera
 End Class

@@ -24,7 +24,8 @@ Public Class DynamicContractResolver
                  GetType(FicheroComprasDetalleCabecera), _
                  GetType(FicheroBolsasDetalleCabecera), _
                  GetType(FicheroPedidosDetalleCabecera), _
-                 GetType(FicheroCarterasDetalleCabecera)
+                 GetType(FicheroCarterasDetalleCabecera), _
+                 GetType(FicheroTransmisionesDetalleCabecera)
                 ' lineasItem is always kept so the nested lines still reach the output. With an
                 ' empty list the header writes only its lines.
                 properties = properties.Where(Function(p) p.PropertyName.Equals("lineasItem") OrElse _visibleProps.Contains(p.PropertyName)).ToList()
@@ -35,7 +36,9 @@ Public Class DynamicContractResolver
                  GetType(FicheroPedidosDetalleLineas), _
                  GetType(FicheroCarterasDetalleLineas), _
                  GetType(FicheroEncargosLineas), _
-                 GetType(FicheroClientesLineas)
+                 GetType(FicheroClientesLineas), _
+                 GetType(FicheroTransmisionesDetalleLineas), _
+                 GetType(FicheroPromocionesLineas)
                 properties = properties.Where(Function(p) _visibleProps.Contains(p.PropertyName)).ToList()
         End Select
 

@@ -1,4 +1,4 @@
-Public Class EnumDataExtractor
+Partial Public Class EnumDataExtractor
 
     ''' <summary>
     ''' Explicit numbers stay fixed even if members are reordered.
@@ -24,11 +24,6 @@ Public Class EnumDataExtractor
         CLIENTES
         TRANSMISIONES
         PROMOCIONES
-    End Enum
-
-    Public Enum eTipoConexion As Byte
-        Access
-        SQLServer
     End Enum
 
 End Class

@@ -1,4 +1,4 @@
-Public Class EnumDataExtractor
+Partial Public Class EnumDataExtractor
 #Region "Proceso Externo"
     Enum eTipoProceso
         HuecoFarmaExport

@@ -384,3 +384,7 @@ Public Class FicheroBolsasDetalleLineas
     End Property
 
 End Class
+
+Public Class FicheroBolsasCabecera
+    Inherits FicheroCabecera
+End Class

@@ -323,3 +323,7 @@ Public Class FicheroCarterasDetalleLineas
     End Property
 
 End Class
+
+Public Class FicheroCarterasCabecera
+    Inherits FicheroCabecera
+End Class

@@ -397,3 +397,7 @@ Public Class FicheroClientesLineas
         End Set
     End Property
 End Class
+
+Public Class FicheroClientesCabecera
+    Inherits FicheroCabecera
+End Class

@@ -77,3 +77,7 @@ Public Class FicheroEncargos
     End Function
 
 End Class
+
+Public Class FicheroEncargosCabecera
+    Inherits FicheroCabecera
+End Class

@@ -77,3 +77,7 @@ Public Class FicheroPedidos
         Return dict
     End Function
 End Class
+
+Public Class FicheroPedidosCabecera
+    Inherits FicheroCabecera
+End Class

@@ -107,3 +107,7 @@ Imports Newtonsoft.Json
     Public Property Items As List(Of FicheroStockLineas)
 
 End Class
+
+Public Class FicheroStockCabecera
+    Inherits FicheroCabecera
+End Class

@@ -84,3 +84,20 @@ Public Class FicheroTransmisionesDetalleCabecera
     Public Property lineasItem As List(Of FicheroTransmisionesDetalleLineas)
 
 End Class
+
+Public Class FicheroTransmisionesCabecera
+    Inherits FicheroCabecera
+End Class
+
+''' <summary>
+''' One article line of a transmission, the 910xx fields.
+''' </summary>
+Public Class FicheroTransmisionesDetalleLineas
+    Public Property IdTransmision As String
+    Public Property CNArticulo As String
+    Public Property Denominacion As String
+    Public Property Pedidas As Integer
+    Public Property Servidas As Integer
+    Public Property Faltas As Integer
+    Public Property Incidencia As String
+End Class

@@ -171,7 +171,7 @@ Public Class UDataExtractor
         Try
             Utils.LogHistoryCall(String.Format("{0} {1}", salida.CodResp, salida.DescripResp), False)
             ' salida is never Nothing here. A serialisation failure returns an empty string.
-            respuesta = JsonConvert.SerializeObject(salida, New JsonSerializerSettings() With {.MissingMemberHandling = MissingMemberHandling.Ignore, .Formatting = Formatting.Indented})
+            respuesta = JsonConvert.SerializeObject(salida, New JsonSerializerSettings() With {.MissingMemberHandling = MissingMemberHandling.Ignore, .Formatting = Newtonsoft.Json.Formatting.Indented})
         Catch ex As Exception
             Utils.Log(ex.ToString & " " & parametros & " " & respuesta, TryCast(repo, IDatosConexion))
         End Try
@@ -300,8 +300,9 @@ Public Class UDataExtractor
                 filtrosCustom = ParseFiltrosCustom(ficC, listaIdsCamposVisibles)
                 If filtrosCustom IsNot Nothing Then
                     ' Stricter than the other types: any filter marked invalid rejects the
-                    ' purchases file, even one with a non-empty cadenaFiltro.
-                    If filtrosCustom.Any(Function(x) Not x.cadValida) Then
+                    ' purchases file, even one with a non-empty cadenaFiltro. cadenaFiltro is read
+                    ' first, since its getter is what clears cadValida.
+                    If filtrosCustom.Any(Function(x) x.cadenaFiltro IsNot Nothing AndAlso Not x.cadValida) Then
                         salida = New RespuestaSalida With {.CodResp = "08", .DescripResp = "Fichero no generado, filtros incorrectos"}
                     End If
                 End If
@@ -698,7 +699,7 @@ Public Class UDataExtractor
                     Using jw As JsonTextWriter = New JsonTextWriter(sw)
                         Dim serializer As New JsonSerializer
                         serializer.MissingMemberHandling = MissingMemberHandling.Ignore
-                        serializer.Formatting = Formatting.Indented
+                        serializer.Formatting = Newtonsoft.Json.Formatting.Indented
                         ' Limits the output to the visible property names.
                         Dim resolver As IContractResolver = New DynamicContractResolver(visibleProps)
                         serializer.ContractResolver = resolver
@@ -774,7 +775,7 @@ Public Class UDataExtractor
                         Dim confLat As String = JsonConvert.SerializeObject(Me.confLatencia,
                                              New JsonSerializerSettings() With {
                                                  .MissingMemberHandling = MissingMemberHandling.Ignore,
-                                                 .Formatting = Formatting.Indented
+                                                 .Formatting = Newtonsoft.Json.Formatting.Indented
                                              })
                         ' Only a call that passed is saved, so a rejected call does not restart
                         ' the interval.
@@ -787,7 +788,7 @@ Public Class UDataExtractor
                         Dim confLat As String = JsonConvert.SerializeObject(Me.confLatencia,
                                              New JsonSerializerSettings() With {
                                                  .MissingMemberHandling = MissingMemberHandling.Ignore,
-                                                 .Formatting = Formatting.Indented
+                                                 .Formatting = Newtonsoft.Json.Formatting.Indented
                                              })
                         docConf.DocumentElement.SelectSingleNode("lat").InnerText = confLat
                         docConf.Save(filePath)
@@ -876,11 +877,11 @@ Public Class UDataExtractor
                                 Else
                                     ' A defined code other than these three falls through to 02.
                                     Select Case CType(scodeval, EnumDataExtractor.LicenceResultCode)
-                                        Case EnumDataExtractor.LicenceResultCode.PASS
+                                        Case EnumDataExtractor.LicenceResultCode.AuthenticationError
                                             Return New RespuestaSalida With {.CodResp = "05", .DescripResp = "Datos de acceso incorrectos"}
-                                        Case EnumDataExtractor.LicenceResultCode.USERNOTACTIVE
+                                        Case EnumDataExtractor.LicenceResultCode.UserDisabled
                                             Return New RespuestaSalida With {.CodResp = "07", .DescripResp = "Datos de acceso incorrectos: Usuario no activo"}
-                                        Case EnumDataExtractor.LicenceResultCode.EXPIREDLICENCE
+                                        Case EnumDataExtractor.LicenceResultCode.NotLicensed
                                             Return New RespuestaSalida With {.CodResp = "03", .DescripResp = "Licencia caducada o no válida"}
                                     End Select
                                 End If
@@ -973,7 +974,7 @@ Public Class UDataExtractor
         Dim filtrosValidos As New List(Of FiltroGenerico)
         Try
             If FiltrosTotal IsNot Nothing AndAlso FiltrosTotal.Any Then
-                For Each filter In FiltrosTotal
+                For Each filter As FiltroGenerico In FiltrosTotal
                     If Not IsNumeric(filter.campo) Then
                         If fich.dictCampos.Any(Function(x) x.Value.Item1.Equals(filter.campo)) Then
                             ' Equals compares the names case-sensitively.
@@ -1027,7 +1028,7 @@ Public Class UDataExtractor
                                                                               End If
                                                                               Dim vCadD As String = JsonConvert.SerializeObject(Me.confCad, New JsonSerializerSettings() With {
                                                                                     .MissingMemberHandling = MissingMemberHandling.Ignore,
-                                                                                    .Formatting = Formatting.Indented})
+                                                                                    .Formatting = Newtonsoft.Json.Formatting.Indented})
                                                                               snCadena = Utils.EncryptData(vCadD)
                                                                           End If
                                                                           Return aggr
