@@ -4,9 +4,9 @@ Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 ''' <summary>
-''' Stand-in for an Access or SQL Server command: before the statement runs on SQLite it turns the
-''' forms of those engines that SQLite lacks into SQLite's. Dates are stored as
-''' 'yyyy-MM-dd HH:mm:ss' text.
+''' Stand-in for the pharmacy database engines: an Access or SQL Server command. Before the
+''' statement runs on SQLite it turns the forms of those engines that SQLite lacks into SQLite's.
+''' Dates are stored as 'yyyy-MM-dd HH:mm:ss' text.
 ''' </summary>
 Public Class BBDDSqliteCommand
     Inherits DbCommand

@@ -2,8 +2,9 @@ Imports System.Data.Common
 Imports Mono.Data.Sqlite
 
 ''' <summary>
-''' Stand-in for an Access or SQL Server connection over a SQLite file. An Access string (it names
-''' a Provider) opens its Data Source; a SQL Server string opens its Initial Catalog.
+''' Stand-in for the pharmacy database engines: an Access or SQL Server connection over a SQLite
+''' file. An Access string (it names a Provider) opens its Data Source; a SQL Server string opens
+''' its Initial Catalog.
 ''' </summary>
 Public Class BBDDSqliteConnection
     Inherits DbConnection
