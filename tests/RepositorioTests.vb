@@ -52,11 +52,16 @@ Public Class RepositorioTests
         Assert.Equal({1, 2}, Ventas(EnumDataExtractor.eTipoConexion.Access, custom:="(NLinea,=,1)").Select(Function(c) c.IdVenta))
     End Sub
 
+    ''' <summary>
+    ''' A date-only "=" matches the whole day in SQL Server and only midnight in Access.
+    ''' </summary>
     <Theory>
-    <InlineData(EnumDataExtractor.eTipoConexion.SQLServer)>
-    <InlineData(EnumDataExtractor.eTipoConexion.Access)>
-    Public Sub FiltroDeFechaEnCadaDialecto(tipo As EnumDataExtractor.eTipoConexion)
+    <InlineData(EnumDataExtractor.eTipoConexion.SQLServer, New Integer() {1})>
+    <InlineData(EnumDataExtractor.eTipoConexion.Access, New Integer() {})>
+    Public Sub FiltroDeFechaEnCadaDialecto(tipo As EnumDataExtractor.eTipoConexion, igualAlDia As Integer())
         Entorno.NuevaBaseDatos(FILAS_VENTAS)
+        Assert.Equal(igualAlDia, Ventas(tipo, custom:="(FechaVenta,=,01/02/26)").Select(Function(c) c.IdVenta))
+        Assert.Equal({1, 2}, Ventas(tipo, custom:="(Observaciones,nulo)").Select(Function(c) c.IdVenta))
         Assert.Equal({1}, Ventas(tipo, custom:="(FechaVenta,<,02/02/26)").Select(Function(c) c.IdVenta))
         Assert.Equal({2}, Ventas(tipo, custom:="(FechaVenta,>=,02/02/26)").Select(Function(c) c.IdVenta))
         Assert.Equal({1}, Ventas(tipo, custom:="(FechaVenta,<,01/02/26 10:20:31)").Select(Function(c) c.IdVenta))

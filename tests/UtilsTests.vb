@@ -14,7 +14,7 @@ Public Class UtilsTests
     End Sub
 
     <Fact>
-    Public Sub LogHistoryCallBorraLosMesesDeDosAtrasOMas()
+    Public Sub LogsYBorradoDelHistoricoDeDosMesesAtrasOMas()
         Entorno.Preparar()
         ' The clean-up lists the folder by the code's own name of it.
         Directory.CreateDirectory("C:\QuaretroWin\Datos\Log")
@@ -29,6 +29,8 @@ Public Class UtilsTests
         Assert.False(File.Exists(fichero(2)))
         Assert.False(File.Exists(fichero(14)))
         Assert.Contains("0001 01", File.ReadAllText(Utils.RutaActualHistoyCallUDE))
+        Utils.Log("error de prueba", New ConexionSQL)
+        Assert.Contains("error de prueba", File.ReadAllText(Constants.RUTALOGU360 & "UDataExtractor.log"))
     End Sub
 
     <Fact>
