@@ -50,7 +50,7 @@ Public Class FiltroGenerico
                 ' The first and last characters are dropped as delimiters before splitting on
                 ' commas, so "(3,>=,10)" gives campo 3, operador >=, valor 10. Empty pieces are
                 ' removed, which means a value can never contain a comma.
-                Dim listFiltro As List(Of String) = Trim(_cadena).Substring(1, _cadena.Length - 2).Split({","}, StringSplitOptions.RemoveEmptyEntries).ToList
+                Dim listFiltro As List(Of String) = Trim(_cadena).Substring(1, Trim(_cadena).Length - 2).Split({","}, StringSplitOptions.RemoveEmptyEntries).ToList
                 ' Only the nulo operator may come without a value.
                 If listFiltro?.Any AndAlso (listFiltro.Count = 3 OrElse (listFiltro.Count = 2 AndAlso listFiltro(1) = OPERADOR_NULO)) Then
                     Me.campo = listFiltro(0)
@@ -220,9 +220,6 @@ Public Class FiltroGenerico
                                                             Return String.Empty
                                                         End If
                                                     Else
-                                                        ' MM/yyyy passes the check above but matches neither
-                                                        ' form here, so it yields an empty string while
-                                                        ' cadValida stays True.
                                                         If DateTime.TryParseExact(Me.valor, "dd/MM/yy HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, fecha) Then
                                                             ' For = the column is formatted to the same text as
                                                             ' the value, so a date-only value matches any time
@@ -240,6 +237,9 @@ Public Class FiltroGenerico
                                                             Else
                                                                 Return String.Format("AND {0} {1} '{2}'", camposFiltro.Value.Item1, operador, fecha.ToString("dd/MM/yy"))
                                                             End If
+                                                        ElseIf DateTime.TryParseExact(Me.valor, "MM/yyyy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, fecha) Then
+                                                            ' As in Access, MM/yyyy stands for the first day of that month.
+                                                            Return String.Format("AND {0} {1} '{2}'", camposFiltro.Value.Item1, operador, fecha.ToString("dd/MM/yy"))
                                                         Else
                                                             Return String.Empty
                                                         End If

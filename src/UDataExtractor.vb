@@ -93,8 +93,8 @@ Public Class UDataExtractor
             If salida IsNot Nothing Then
                 Exit Try
             End If
-            ' Needs repo from the config step. If the config could not be read, this call throws,
-            ' and the Catch below turns that into code 02.
+            ' Needs repo from the config step, which ends the call with 02 when the config could not
+            ' be read.
             Dim datosFarmacia = repo.ObtenerDatosFarmacia()
             If datosFarmacia Is Nothing Then
                 salida = New RespuestaSalida With {.CodResp = "02", .DescripResp = "Fichero no generado"}
@@ -150,7 +150,8 @@ Public Class UDataExtractor
                         GenerarFicheroPromociones(param, datosFarmacia, listaIdsCamposVisibles)
                 End Select
                 ' A generator sets salida only when it rejects the filters. The zips already built
-                ' in this call are deleted and no further files are made.
+                ' in this call are deleted, their paths dropped so that the answer stays 08, and no
+                ' further files are made.
                 If salida IsNot Nothing Then
                     Utils.DeleteFiles(lFilePathJson)
                     Exit For
@@ -731,7 +732,7 @@ Public Class UDataExtractor
     End Function
     ''' <summary>
     ''' Everything here runs under lockConfFile, so instances in the same process read and save the
-    ''' file one at a time. Any failure is only logged and leaves salida as it was.
+    ''' file one at a time. Any failure is logged and ends the call with 02.
     ''' </summary>
     Private Sub ReadConfFile_TestLatencia()
         Try
@@ -797,6 +798,7 @@ Public Class UDataExtractor
             End SyncLock
         Catch ex As Exception
             Utils.Log(ex.ToString)
+            salida = New RespuestaSalida With {.CodResp = "02", .DescripResp = "Fichero no generado"}
         End Try
     End Sub
     ''' <summary>
@@ -922,7 +924,7 @@ Public Class UDataExtractor
     Private Function ParseParametrosEntrada(entrada As String) As ParamEntrada
         Dim pEntrada As ParamEntrada = Nothing
         Try
-            ' Empty input returns Nothing, which ends the call with 02.
+            ' Empty input, or input without both ids, returns Nothing, which ends the call with 02.
             If Not String.IsNullOrEmpty(entrada) Then
                 pEntrada = JsonConvert.DeserializeObject(Of ParamEntrada)(entrada, New JsonSerializerSettings() With {.MissingMemberHandling = MissingMemberHandling.Ignore})
                 pEntrada.IdLlamada = pEntrada.IdLlamada.PadLeft(2, "0"c)
@@ -930,6 +932,7 @@ Public Class UDataExtractor
             End If
         Catch ex As Exception
             Utils.Log(ex.ToString, Nothing)
+            pEntrada = Nothing
         End Try
         Return pEntrada
     End Function
@@ -1042,7 +1045,7 @@ Public Class UDataExtractor
                         ' call, whether or not the value changed.
                         If nodCar Is Nothing Then
                             Dim nodo_cmd As XmlNode = docConf.CreateNode(XmlNodeType.Element, "ab", String.Empty)
-                            docConf.DocumentElement.AppendChild(nodo_cmd)
+                            nodCar = docConf.DocumentElement.AppendChild(nodo_cmd)
                             docConf.Save(filePath)
                         End If
                         docConf.DocumentElement.SelectSingleNode("ab").InnerText = snCadena

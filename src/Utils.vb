@@ -175,16 +175,18 @@ Public Class Utils
         Try
             Dim plainbytes As Byte() = Encoding.Unicode.GetBytes(plaintext)
             Dim encryptedStream As New MemoryStream()
-            Dim aesProvider As New AesCryptoServiceProvider()
-            Dim claveEncriptado As String = "<ENCRYPTION_KEY>"
+            Using aesProvider As New AesCryptoServiceProvider()
+                Dim claveEncriptado As String = "<ENCRYPTION_KEY>"
 
-            aesProvider.Key = TruncateHash(claveEncriptado, aesProvider.KeySize \ 8)
-            aesProvider.IV = TruncateHash("", aesProvider.BlockSize \ 8)
+                aesProvider.Key = TruncateHash(claveEncriptado, aesProvider.KeySize \ 8)
+                aesProvider.IV = TruncateHash("", aesProvider.BlockSize \ 8)
 
-            Dim cryptoStream As New CryptoStream(encryptedStream, aesProvider.CreateEncryptor(), CryptoStreamMode.Write)
-            cryptoStream.Write(plainbytes, 0, plainbytes.Length)
-            cryptoStream.FlushFinalBlock()
-            result = Convert.ToBase64String(encryptedStream.ToArray())
+                Using transform = aesProvider.CreateEncryptor(), cryptoStream As New CryptoStream(encryptedStream, transform, CryptoStreamMode.Write)
+                    cryptoStream.Write(plainbytes, 0, plainbytes.Length)
+                    cryptoStream.FlushFinalBlock()
+                    result = Convert.ToBase64String(encryptedStream.ToArray())
+                End Using
+            End Using
 
         Catch ex As Exception
             Throw ex
@@ -198,16 +200,18 @@ Public Class Utils
         Try
             Dim encryptedbytes As Byte() = Convert.FromBase64String(encryptedtext)
             Dim decryptedStream As New MemoryStream()
-            Dim aesProvider As New AesCryptoServiceProvider()
-            Dim claveEncriptado As String = "<ENCRYPTION_KEY>"
+            Using aesProvider As New AesCryptoServiceProvider()
+                Dim claveEncriptado As String = "<ENCRYPTION_KEY>"
 
-            aesProvider.Key = TruncateHash(claveEncriptado, aesProvider.KeySize \ 8)
-            aesProvider.IV = TruncateHash("", aesProvider.BlockSize \ 8)
+                aesProvider.Key = TruncateHash(claveEncriptado, aesProvider.KeySize \ 8)
+                aesProvider.IV = TruncateHash("", aesProvider.BlockSize \ 8)
 
-            Dim cryptoStream As New CryptoStream(decryptedStream, aesProvider.CreateDecryptor(), CryptoStreamMode.Write)
-            cryptoStream.Write(encryptedbytes, 0, encryptedbytes.Length)
-            cryptoStream.FlushFinalBlock()
-            result = Encoding.Unicode.GetString(decryptedStream.ToArray())
+                Using transform = aesProvider.CreateDecryptor(), cryptoStream As New CryptoStream(decryptedStream, transform, CryptoStreamMode.Write)
+                    cryptoStream.Write(encryptedbytes, 0, encryptedbytes.Length)
+                    cryptoStream.FlushFinalBlock()
+                    result = Encoding.Unicode.GetString(decryptedStream.ToArray())
+                End Using
+            End Using
         Catch ex As Exception
             Log(ex.ToString)
             result = encryptedtext
@@ -218,9 +222,11 @@ Public Class Utils
 
     Private Shared Function TruncateHash(key As String, length As Integer) As Byte()
 
-        Dim sha As New SHA256Cng()
-        Dim keyBytes As Byte() = Encoding.Unicode.GetBytes(key)
-        Dim hash As Byte() = sha.ComputeHash(keyBytes)
+        Dim hash As Byte()
+        Using sha As New SHA256Cng()
+            Dim keyBytes As Byte() = Encoding.Unicode.GetBytes(key)
+            hash = sha.ComputeHash(keyBytes)
+        End Using
 
         ReDim Preserve hash(length - 1)
         Return hash
@@ -234,6 +240,7 @@ Public Class Utils
                 For Each strfile As String In lFilePathJson
                     File.Delete(strfile)
                 Next
+                lFilePathJson.Clear()
             End If
         Catch ex As Exception
             Log(ex.ToString)

@@ -48,10 +48,7 @@ Public Class FiltroGenericoTests
         Assert.Equal("AND Fecha > '01/02/26'", Sql("(Fecha,>,01/02/26)", SQLSERVER))
         Assert.Equal("AND FORMAT(Fecha, 'dd/MM/yy HH:mm:ss') = '01/02/26 10:20:30'", Sql("(Fecha,=,01/02/26 10:20:30)", SQLSERVER))
         Assert.Equal("AND Fecha < '01/02/26 10:20:30'", Sql("(Fecha,<,01/02/26 10:20:30)", SQLSERVER))
-        ' SQL Server has no form for a month: nothing is written, and the filter is not rejected.
-        Dim mes = Filtro("(Fecha,=,02/2026)", SQLSERVER)
-        Assert.Equal("", mes.cadenaFiltro)
-        Assert.True(mes.cadValida)
+        Assert.Equal("AND Fecha >= '01/02/26'", Sql("(Fecha,>=,02/2026)", SQLSERVER))
     End Sub
 
     <Fact>

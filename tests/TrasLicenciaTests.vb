@@ -70,12 +70,13 @@ Public Class TrasLicenciaTests
         Dim valido = Iniciar("01*10010-30040", "(IdVenta,>=,8)")
         valido.Ejecutar()
         Assert.Equal({"8"}, Items(valido.lFileOut.First()).Select(Function(i) i("IdVenta").ToString))
-        ' Sales are made first; the stock filter is then rejected and the sales zip is deleted.
+        ' Sales are made first; the stock filter is then rejected and the sales zip is deleted,
+        ' with its path, so that ExtractData answers 08 and not 01.
         Dim rechazado = Iniciar("01*10010-30040", "(IdVenta,>=,8)&(Stock,como,5)")
         rechazado.Ejecutar()
         Assert.Equal("08", rechazado.salida.CodResp)
-        Assert.Equal(1, rechazado.lFilePathJson.Count)
-        Assert.False(File.Exists(rechazado.lFilePathJson.Single()))
+        Assert.Empty(rechazado.lFilePathJson)
+        Assert.False(File.Exists(rechazado.lFileOut.Single().RutaZip))
     End Sub
 
     <Fact>
