@@ -592,21 +592,21 @@ Public Class UDataExtractor
         Dim filename As String = String.Empty
         Dim nombreJson As String = CreateNombreFicheroJson(entrada.IdLlamada, System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.TRANSMISIONES), entrada.IdProducto)
         Try
-            Dim ficC As New FicheroTransmisiones
-            ficC.cabecera = New FicheroTransmisionesCabecera With {
+            Dim ficT As New FicheroTransmisiones
+            ficT.cabecera = New FicheroTransmisionesCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
                 .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.TRANSMISIONES)
             }
             If df IsNot Nothing Then
-                ficC.cabecera.NIF = df.NIF
-                ficC.cabecera.CP = df.CodigoPostal
+                ficT.cabecera.NIF = df.NIF
+                ficT.cabecera.CP = df.CodigoPostal
             End If
-            filtrosMktplace = ParseParametroApi(ficC)
+            filtrosMktplace = ParseParametroApi(ficT)
             filtrosCustom = Nothing
             If Not String.IsNullOrEmpty(param.Filtros) Then
-                filtrosCustom = ParseFiltrosCustom(ficC, listaIdsCamposVisibles)
+                filtrosCustom = ParseFiltrosCustom(ficT, listaIdsCamposVisibles)
                 If filtrosCustom IsNot Nothing Then
                     If filtrosCustom.Any(Function(x) String.IsNullOrEmpty(x.cadenaFiltro) AndAlso Not x.cadValida) Then
                         salida = New RespuestaSalida With {.CodResp = "08", .DescripResp = "Fichero no generado, filtros incorrectos"}
@@ -616,11 +616,11 @@ Public Class UDataExtractor
             If salida IsNot Nothing Then
                 Exit Sub
             End If
-            ficC.Items = repo.ObtenerLineasTransmisiones(entrada, df, filtrosMktplace, filtrosCustom)
-            If ficC.dictCampos.Any(Function(x) listaIdsCamposVisibles.Contains(x.Key)) Then
-                Dim lListaCabecera = (From x In ficC.dictCampos Where listaIdsCamposVisibles.Contains(x.Key) Select x.Value.Item1).ToList
+            ficT.Items = repo.ObtenerLineasTransmisiones(entrada, df, filtrosMktplace, filtrosCustom)
+            If ficT.dictCampos.Any(Function(x) listaIdsCamposVisibles.Contains(x.Key)) Then
+                Dim lListaCabecera = (From x In ficT.dictCampos Where listaIdsCamposVisibles.Contains(x.Key) Select x.Value.Item1).ToList
                 If lListaCabecera IsNot Nothing AndAlso lListaCabecera.Any Then
-                    filename = CreateFicheroJsonZip(nombreJson, ficC, lListaCabecera)
+                    filename = CreateFicheroJsonZip(nombreJson, ficT, lListaCabecera)
                     If Not String.IsNullOrEmpty(filename) Then
                         lFilePathJson.Add(filename)
                         lFileOut.Add(New FicheroSalida With {.Nombre = nombreJson, .RutaZip = filename, .Tipo = EnumDataExtractor.TipoFichero.TRANSMISIONES})

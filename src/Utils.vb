@@ -29,7 +29,7 @@ Public Class Utils
     Private Shared ReadOnly NombreLog As String = "UDataExtractor.log"
     Private Shared ReadOnly lockLogHistoryCall As String = "LOCK_DATALOG_HISTORYCALL"
     Private Shared ReadOnly rutaLogsUDE As String = "C:\QuaretroWin\Datos\Log"
-    Private Shared ReadOnly rutaLogHistoyCallUDE As String = $"{rutaLogsUDE}\{NOMBRELOG_HISTORYCALL}{{0}}.txt"
+    Private Shared ReadOnly rutaLogHistoryCallUDE As String = $"{rutaLogsUDE}\{NOMBRELOG_HISTORYCALL}{{0}}.txt"
     Private Shared LogRedireccionHistoryCall As Action(Of String)
     Const NOMBRELOG_HISTORYCALL As String = "UDataExtractorHC"
 
@@ -44,10 +44,10 @@ Public Class Utils
                 End If
 
                 If Not String.IsNullOrEmpty(rutalog) Then
-                    Dim rutaFichless As String = IO.Path.Combine(rutalog, NombreLog)
+                    Dim rutaFicheroLog As String = IO.Path.Combine(rutalog, NombreLog)
                     Dim dateNow = Now.ToString("dd/MM/yy HH:mm:ss")
                     Dim txtLog As String = $"[{dateNow}] {text}{Environment.NewLine}"
-                    IO.File.AppendAllText(rutaFichless, txtLog)
+                    IO.File.AppendAllText(rutaFicheroLog, txtLog)
                     LogRedireccion?.Invoke(txtLog)
                 End If
             End SyncLock
@@ -57,25 +57,25 @@ Public Class Utils
 
     End Sub
 
-    Public Shared ReadOnly Property RutaActualHistoyCallUDE As String
+    Public Shared ReadOnly Property RutaActualHistoryCallUDE As String
         Get
-            Return String.Format(rutaLogHistoyCallUDE, DateTime.Now.ToString("MMyy"))
+            Return String.Format(rutaLogHistoryCallUDE, DateTime.Now.ToString("MMyy"))
         End Get
     End Property
 
     Public Shared Sub LogHistoryCall(text As String, Optional checkFicherosAnt As Boolean = False)
         Try
 
-            Dim carpeta As String = Path.GetDirectoryName(RutaActualHistoyCallUDE)
+            Dim carpeta As String = Path.GetDirectoryName(RutaActualHistoryCallUDE)
             If Not Directory.Exists(carpeta) Then
                 Directory.CreateDirectory(carpeta)
             End If
 
             SyncLock lockLogHistoryCall
-                If Not String.IsNullOrEmpty(RutaActualHistoyCallUDE) Then
+                If Not String.IsNullOrEmpty(RutaActualHistoryCallUDE) Then
                     Dim dateNow = Now.ToString("dd/MM/yy HH:mm:ss")
                     Dim txtLog As String = $"[{dateNow}] {text}{Environment.NewLine}"
-                    IO.File.AppendAllText(RutaActualHistoyCallUDE, txtLog)
+                    IO.File.AppendAllText(RutaActualHistoryCallUDE, txtLog)
                     LogRedireccionHistoryCall?.Invoke(txtLog)
                 End If
             End SyncLock
@@ -85,7 +85,7 @@ Public Class Utils
 
         Try
             If checkFicherosAnt Then
-                ProcesaFicherosAntiguos(rutaLogsUDE, RutaActualHistoyCallUDE, NOMBRELOG_HISTORYCALL, ".txt")
+                ProcesaFicherosAntiguos(rutaLogsUDE, RutaActualHistoryCallUDE, NOMBRELOG_HISTORYCALL, ".txt")
             End If
         Catch ex As Exception
 

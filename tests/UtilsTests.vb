@@ -28,7 +28,7 @@ Public Class UtilsTests
         Assert.True(File.Exists(fichero(1)))
         Assert.False(File.Exists(fichero(2)))
         Assert.False(File.Exists(fichero(14)))
-        Assert.Contains("0001 01", File.ReadAllText(Utils.RutaActualHistoyCallUDE))
+        Assert.Contains("0001 01", File.ReadAllText(Utils.RutaActualHistoryCallUDE))
         Utils.Log("error de prueba", New ConexionSQL)
         Assert.Contains("error de prueba", File.ReadAllText(Constants.RUTALOGU360 & "UDataExtractor.log"))
     End Sub
