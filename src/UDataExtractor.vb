@@ -189,8 +189,7 @@ Public Class UDataExtractor
         ' string. Nothing is returned only if the task cannot be started. Because the work uses
         ' instance fields, concurrent tasks need separate instances.
         Try
-            Dim tarea As Task(Of Object) = Task.Factory.StartNew(Of Object)(Function() ExtractData(parametros))
-            Return tarea
+            Return Task.Factory.StartNew(Of Object)(Function() ExtractData(parametros))
         Catch ex As Exception
             Utils.Log(ex.ToString, Nothing)
         End Try
@@ -702,8 +701,7 @@ Public Class UDataExtractor
                         serializer.MissingMemberHandling = MissingMemberHandling.Ignore
                         serializer.Formatting = Newtonsoft.Json.Formatting.Indented
                         ' Limits the output to the visible property names.
-                        Dim resolver As IContractResolver = New DynamicContractResolver(visibleProps)
-                        serializer.ContractResolver = resolver
+                        serializer.ContractResolver = New DynamicContractResolver(visibleProps)
                         serializer.ReferenceLoopHandling = ReferenceLoopHandling.Ignore
                         serializer.Serialize(jw, info)
                     End Using
@@ -738,8 +736,7 @@ Public Class UDataExtractor
         Try
             SyncLock lockConfFile
                 docConf = New XmlDocument()
-                Dim xmlFileText As String = File.ReadAllText(filePath)
-                docConf.LoadXml(xmlFileText)
+                docConf.LoadXml(File.ReadAllText(filePath))
                 ' UW = "1" selects Access and any other value selects SQL Server. A missing UW
                 ' node throws and ends this step.
                 TipoConexion = If(docConf.DocumentElement.SelectSingleNode("UW").InnerText <> "1", EnumDataExtractor.eTipoConexion.SQLServer, EnumDataExtractor.eTipoConexion.Access)
@@ -1017,25 +1014,25 @@ Public Class UDataExtractor
                         ' Aggregate hands each token to the lambda together with the one before
                         ' it, because the lambda returns the current token as the next seed. A
                         ' single-token list never calls the lambda.
-                        Dim addCars As String = arrayCampos.Aggregate(Function(seed, aggr)
-                                                                          If seed = param.IdLlamada Then
-                                                                              lCamposPApi.Add(aggr)
-                                                                          ElseIf seed = "CA" AndAlso Not String.IsNullOrEmpty(aggr) AndAlso IsNumeric(aggr) Then
-                                                                              If Me.confCad Is Nothing Then
-                                                                                  Me.confCad = New List(Of CadConfig)
-                                                                              End If
-                                                                              If Not Me.confCad.Any(Function(x) x.IdProducto = Me.param.IdProducto AndAlso x.IdLlamada = Me.param.IdLlamada) Then
-                                                                                  Me.confCad.Add(New CadConfig() With {.IdProducto = Me.param.IdProducto, .IdLlamada = Me.param.IdLlamada, .N = CInt(aggr)})
-                                                                              Else
-                                                                                  Me.confCad.Where(Function(x) x.IdProducto = Me.param.IdProducto AndAlso x.IdLlamada = Me.param.IdLlamada).FirstOrDefault.N = CInt(aggr)
-                                                                              End If
-                                                                              Dim vCadD As String = JsonConvert.SerializeObject(Me.confCad, New JsonSerializerSettings() With {
-                                                                                    .MissingMemberHandling = MissingMemberHandling.Ignore,
-                                                                                    .Formatting = Newtonsoft.Json.Formatting.Indented})
-                                                                              snCadena = Utils.EncryptData(vCadD)
-                                                                          End If
-                                                                          Return aggr
-                                                                      End Function)
+                        arrayCampos.Aggregate(Function(seed, aggr)
+                                                  If seed = param.IdLlamada Then
+                                                      lCamposPApi.Add(aggr)
+                                                  ElseIf seed = "CA" AndAlso Not String.IsNullOrEmpty(aggr) AndAlso IsNumeric(aggr) Then
+                                                      If Me.confCad Is Nothing Then
+                                                          Me.confCad = New List(Of CadConfig)
+                                                      End If
+                                                      If Not Me.confCad.Any(Function(x) x.IdProducto = Me.param.IdProducto AndAlso x.IdLlamada = Me.param.IdLlamada) Then
+                                                          Me.confCad.Add(New CadConfig() With {.IdProducto = Me.param.IdProducto, .IdLlamada = Me.param.IdLlamada, .N = CInt(aggr)})
+                                                      Else
+                                                          Me.confCad.Where(Function(x) x.IdProducto = Me.param.IdProducto AndAlso x.IdLlamada = Me.param.IdLlamada).FirstOrDefault.N = CInt(aggr)
+                                                      End If
+                                                      Dim vCadD As String = JsonConvert.SerializeObject(Me.confCad, New JsonSerializerSettings() With {
+                                                            .MissingMemberHandling = MissingMemberHandling.Ignore,
+                                                            .Formatting = Newtonsoft.Json.Formatting.Indented})
+                                                      snCadena = Utils.EncryptData(vCadD)
+                                                  End If
+                                                  Return aggr
+                                              End Function)
                         If lCamposPApi.Any() Then
                             For Each s In lCamposPApi
                                 FiltrosTotal.Add(New FiltroGenerico(Trim(s), fich.dictCampos))
@@ -1088,7 +1085,6 @@ Public Class UDataExtractor
     ''' "A-12.5" gives "125", or "12.5" with ConPuntos. Empty or blank input gives an empty string.
     ''' </summary>
     Private Function ExtraerNumStr(Cadenatexto As String, Optional ConPuntos As Boolean = False, Optional ConComas As Boolean = False) As String
-        Dim ValNum As String
         Dim ABC As String
         ABC = "0123456789"
         If ConComas Then
@@ -1099,8 +1095,7 @@ Public Class UDataExtractor
         End If
         Cadenatexto = Trim(Cadenatexto)
         If Len(Cadenatexto) = 0 Then
-            ValNum = ""
-            Return ValNum
+            Return ""
         End If
         Dim Llevar As String = ""
         ' Mid and Len are 1-based, so the loop starts at 1.
@@ -1109,8 +1104,7 @@ Public Class UDataExtractor
                 Llevar = Llevar & Mid(Cadenatexto, iL, 1)
             End If
         Next
-        ValNum = Llevar
-        Return ValNum
+        Return Llevar
     End Function
     ''' <summary>
     ''' A non-empty message from Comprobar means another process is running, and it is returned as
