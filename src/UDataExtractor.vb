@@ -234,7 +234,7 @@ Public Class UDataExtractor
             ficV.cabecera = New FicheroVentasCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.VENTAS)
             }
             If df IsNot Nothing Then
@@ -287,7 +287,7 @@ Public Class UDataExtractor
             ficC.cabecera = New FicheroComprasCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.ALBARANES)
             }
             If df IsNot Nothing Then
@@ -333,7 +333,7 @@ Public Class UDataExtractor
             ficS.cabecera = New FicheroStockCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.ARTICULOS)
             }
             If df IsNot Nothing Then
@@ -376,7 +376,7 @@ Public Class UDataExtractor
             ficB.cabecera = New FicheroBolsasCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.BOLSAS)
             }
             If df IsNot Nothing Then
@@ -421,7 +421,7 @@ Public Class UDataExtractor
             ficP.cabecera = New FicheroPedidosCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.PEDIDOS)
             }
             If df IsNot Nothing Then
@@ -466,7 +466,7 @@ Public Class UDataExtractor
             ficC.cabecera = New FicheroCarterasCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.CARTERAS)
             }
             If df IsNot Nothing Then
@@ -509,7 +509,7 @@ Public Class UDataExtractor
             ficE.cabecera = New FicheroEncargosCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.ENCARGOS)
             }
             If df IsNot Nothing Then
@@ -552,7 +552,7 @@ Public Class UDataExtractor
             ficC.cabecera = New FicheroClientesCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.CLIENTES)
             }
             If df IsNot Nothing Then
@@ -595,7 +595,7 @@ Public Class UDataExtractor
             ficT.cabecera = New FicheroTransmisionesCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.TRANSMISIONES)
             }
             If df IsNot Nothing Then
@@ -638,7 +638,7 @@ Public Class UDataExtractor
             ficP.cabecera = New FicheroPromocionesCabecera With {
                 .Nombre_pack = If(dMarketplace IsNot Nothing, dMarketplace.NombrePack, String.Empty),
                 .Fecha_renov = If(dMarketplace IsNot Nothing, dMarketplace.ProximaRenovacion, String.Empty),
-                .Fecha = DateTime.Now.ToString("dd/MM/yy HH:mm:ss"),
+                .Fecha = DateTime.Now.ToString(FormatosFecha.FECHAHORACOMPLETA),
                 .Tipo = System.Enum.GetName(GetType(EnumDataExtractor.TipoFichero), EnumDataExtractor.TipoFichero.PROMOCIONES)
             }
             If df IsNot Nothing Then

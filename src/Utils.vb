@@ -40,12 +40,12 @@ Public Class Utils
                 If conex IsNot Nothing Then
                     rutalog = conex.RutaLog
                 Else
-                    rutalog = "C:\QuaretroWin\Programa\"
+                    rutalog = Constants.RUTALOGU360
                 End If
 
                 If Not String.IsNullOrEmpty(rutalog) Then
                     Dim rutaFicheroLog As String = IO.Path.Combine(rutalog, NombreLog)
-                    Dim dateNow = Now.ToString("dd/MM/yy HH:mm:ss")
+                    Dim dateNow = Now.ToString(FormatosFecha.FECHAHORACOMPLETA)
                     Dim txtLog As String = $"[{dateNow}] {text}{Environment.NewLine}"
                     IO.File.AppendAllText(rutaFicheroLog, txtLog)
                     LogRedireccion?.Invoke(txtLog)
@@ -73,7 +73,7 @@ Public Class Utils
 
             SyncLock lockLogHistoryCall
                 If Not String.IsNullOrEmpty(RutaActualHistoryCallUDE) Then
-                    Dim dateNow = Now.ToString("dd/MM/yy HH:mm:ss")
+                    Dim dateNow = Now.ToString(FormatosFecha.FECHAHORACOMPLETA)
                     Dim txtLog As String = $"[{dateNow}] {text}{Environment.NewLine}"
                     IO.File.AppendAllText(RutaActualHistoryCallUDE, txtLog)
                     LogRedireccionHistoryCall?.Invoke(txtLog)
